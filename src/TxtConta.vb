@@ -24,7 +24,6 @@ Public Class TxtConta
         If Mask = "" Then
             Mask = "##&##&##&##&###"
             Call SetMask()
-            Text = tmpMask
         End If
 
         ' This call is required by the Windows Form Designer.
