@@ -146,7 +146,6 @@ Public Class TxtConta
                     SelectionStart = intlstr
                 End If
             Case Keys.Delete
-                Text = ""
                 For a = intlstr To aMask.Length - 1
                     Select Case aMskMask.GetValue(a)
                         Case "&"
@@ -498,6 +497,7 @@ Public Class TxtConta
         If Text.Trim = "" Then
             Me.Reset = 1
         End If
+        MyBase.OnTextChanged(e)
     End Sub
 
 End Class

@@ -51,8 +51,10 @@ Public Class TxtContaTests
     Public Sub SuprimirVuelveALaMascaraEnBlanco()
         Dim c As New Caja()
         c.Teclea("12345")
+        c.SelectionStart = 3
         Assert.True(c.Pulsa(Keys.Delete))
-        Assert.Equal("xx.xx.xx.xx.xxx", c.Text)
+        Assert.Equal("12.xx.xx.xx.xxx", c.Text)
+        Assert.Equal(4, c.SelectionStart)
     End Sub
 
     <Fact>
@@ -107,7 +109,10 @@ Public Class TxtContaTests
     <Fact>
     Public Sub ResetYTextoEnBlanco()
         Dim c As New Caja()
+        Dim avisos As Integer = 0
+        AddHandler c.TextChanged, Sub() avisos += 1
         c.Teclea("12345")
+        Assert.True(avisos > 0)
         c.Reset = True
         Assert.Equal("xx.xx.xx.xx.xxx", c.Text)
         c.Teclea("12345")
