@@ -48,7 +48,7 @@ Public Class TxtContaTests
     End Sub
 
     <Fact>
-    Public Sub SuprimirVuelveALaMascaraEnBlanco()
+    Public Sub SuprimirBorraDesdeElCursor()
         Dim c As New Caja()
         c.Teclea("12345")
         c.SelectionStart = 3
