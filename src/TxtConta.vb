@@ -185,7 +185,7 @@ Public Class TxtConta
 
         If System.Char.IsControl(e.KeyChar) Then
 
-            If Asc(e.KeyChar) = 8 Then
+            If e.KeyChar = ControlChars.Back Then
                 If intlstr <> 0 Then
                     Select Case aMskMask.GetValue(intlstr - 1)
                         Case "&"
@@ -495,7 +495,7 @@ Public Class TxtConta
     Protected Overrides Sub OnTextChanged(ByVal e As System.EventArgs)
         ' A blank text brings the placeholder mask back.
         If Text.Trim = "" Then
-            Me.Reset = 1
+            Me.Reset = True
         End If
         MyBase.OnTextChanged(e)
     End Sub
