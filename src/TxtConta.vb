@@ -271,8 +271,7 @@ Public Class TxtConta
 
         'the string removes non numeric characters
         strfixtemp = Text
-        strfix3 = "0123456789"
-        strTemp = FilterString(strfixtemp, strfix3)
+        strTemp = FilterString(strfixtemp, "0123456789")
         Text = strfixtemp
 
         ' An entry made only of zeros gives an empty account and level 0.
@@ -285,8 +284,7 @@ Public Class TxtConta
                         ' digits leaves interval unchanged, so the next slice also covers that
                         ' segment.
                         strfixre = Text.Substring(interval, cn - interval)
-                        strfix3 = "0123456789"
-                        strTemp = FilterString(strfixre, strfix3)
+                        strTemp = FilterString(strfixre, "0123456789")
                         If strTemp <> vbNullString Then
                             strfixre = strTemp
                             ' The digits are left-padded with zeros to the slice width. Example:
@@ -307,8 +305,7 @@ Public Class TxtConta
 
                         strfixre = ""
                         strfixre = Text.Substring(interval, cn + 1 - interval)
-                        strfix3 = "0123456789"
-                        strTemp = FilterString(strfixre, strfix3)
+                        strTemp = FilterString(strfixre, "0123456789")
                         If strTemp <> vbNullString Then
                             strfixre = strTemp
                             Do While strfixre.Length < cn + 1 - interval
@@ -408,7 +405,6 @@ Public Class TxtConta
             Dim decistr As Long
             Dim lstr As String
             Dim strfix2 As String
-            Dim strfix3 As String
 
 
             interval = 0
@@ -416,8 +412,7 @@ Public Class TxtConta
             decistr = 0
             lstr = ""
             Dim strfix As String = Text
-            strfix3 = "0123456789"
-            strTemp = FilterString(strfix, strfix3)
+            strTemp = FilterString(strfix, "0123456789")
             Text = strfix
 
             If CDbl(strTemp) <> 0 Then
@@ -428,8 +423,7 @@ Public Class TxtConta
                         Case "&"
                             strfixre = ""
                             strfixre = Text.Substring(interval, cn - interval)
-                            strfix3 = "0123456789"
-                            strfix2 = FilterString(strfixre, strfix3)
+                            strfix2 = FilterString(strfixre, "0123456789")
                             If Not strfix2 = vbNullString Then
                                 strfixre = strfix2
                                 Do While strfixre.Length < cn - interval
@@ -445,8 +439,7 @@ Public Class TxtConta
 
                             strfixre = ""
                             strfixre = Text.Substring(interval, cn + 1 - interval)
-                            strfix3 = "0123456789"
-                            strfix2 = FilterString(strfixre, strfix3)
+                            strfix2 = FilterString(strfixre, "0123456789")
 
                             If Not strfix2 = vbNullString Then
                                 strfixre = strfix2
