@@ -13,7 +13,7 @@ Public Class TxtConta
     Private aMask() As Char
     Private tmpMask As String
     Private a As Long 'For Temporarily Variable Values
-    Private ValorNivel As Long = 0
+    Private ValorCuenta As Long = 0
     Private NumNivel As Long = 0
 
     Public Sub New()
@@ -318,7 +318,7 @@ Public Class TxtConta
                 cn = cn + 1
             Loop
         End If
-        ' The setter only stores CLng of this string in ValorNivel, so leading zeros are lost
+        ' The setter only stores CLng of this string in ValorCuenta, so leading zeros are lost
         ' there.
         Cuenta = lstr
         NivelCuenta = decistr
@@ -466,8 +466,8 @@ Public Class TxtConta
             Exit Property
         End Get
         Set(ByVal Value As String)
-            ' The assigned string must convert to Long and is kept only in ValorNivel.
-            ValorNivel = CLng(Value)
+            ' The assigned string must convert to Long and is kept only in ValorCuenta.
+            ValorCuenta = CLng(Value)
         End Set
     End Property
 
