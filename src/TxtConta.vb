@@ -171,7 +171,7 @@ Public Class TxtConta
 
         Dim cn As Long
         Dim interval As Long
-        Dim decistr As Long
+        Dim nivel As Long
         Dim lstr As String
         Dim strfix2 As String
         Dim strfix3 As String
@@ -265,7 +265,7 @@ Public Class TxtConta
 
         interval = 0
         cn = 0
-        decistr = 0
+        nivel = 0
         lstr = ""
 
 
@@ -293,7 +293,7 @@ Public Class TxtConta
                             Do While strfixre.Length < cn - interval
                                 strfixre = "0" & strfixre
                             Loop
-                            decistr = decistr + 1
+                            nivel = nivel + 1
                             lstr = lstr & strfixre
                             interval = cn + 1
                         End If
@@ -311,7 +311,7 @@ Public Class TxtConta
                             Do While strfixre.Length < cn + 1 - interval
                                 strfixre = "0" & strfixre
                             Loop
-                            decistr = decistr + 1
+                            nivel = nivel + 1
                             lstr = lstr & strfixre
                         End If
                 End Select
@@ -321,7 +321,7 @@ Public Class TxtConta
         ' The setter only stores CLng of this string in ValorCuenta, so leading zeros are lost
         ' there.
         Cuenta = lstr
-        NivelCuenta = decistr
+        NivelCuenta = nivel
     End Sub
 
     ''' <summary>
@@ -402,14 +402,14 @@ Public Class TxtConta
             Dim strfixre As String
             Dim cn As Long
             Dim interval As Long
-            Dim decistr As Long
+            Dim nivel As Long
             Dim lstr As String
             Dim strfix2 As String
 
 
             interval = 0
             cn = 0
-            decistr = 0
+            nivel = 0
             lstr = ""
             Dim strfix As String = Text
             strTemp = FilterString(strfix, "0123456789")
@@ -429,7 +429,7 @@ Public Class TxtConta
                                 Do While strfixre.Length < cn - interval
                                     strfixre = "0" & strfixre
                                 Loop
-                                decistr = decistr + 1
+                                nivel = nivel + 1
                                 lstr = lstr & strfixre
                                 interval = cn + 1
                             End If
@@ -446,7 +446,7 @@ Public Class TxtConta
                                 Do While strfixre.Length < cn + 1 - interval
                                     strfixre = "0" & strfixre
                                 Loop
-                                decistr = decistr + 1
+                                nivel = nivel + 1
                                 lstr = lstr & strfixre
                             End If
                     End Select
@@ -460,7 +460,7 @@ Public Class TxtConta
                 Cuenta = lstr
             End If
 
-            NivelCuenta = decistr
+            NivelCuenta = nivel
 
 
             Exit Property
