@@ -173,8 +173,8 @@ Public Class TxtConta
         Dim interval As Long
         Dim nivel As Long
         Dim lstr As String
-        Dim strfix2 As String
-        Dim strfix3 As String
+        Dim strBack As String
+        Dim strTyped As String
         Dim intlstr As Object
         Dim strTemp As String
         Dim strfixre As String
@@ -204,11 +204,11 @@ Public Class TxtConta
                     intlstr = -1
                 End If
                 e.Handled = True
-                strfix2 = ""
+                strBack = ""
                 For a = 0 To aMask.Length - 1
-                    strfix2 = strfix2 + aMask.GetValue(a)
+                    strBack = strBack + aMask.GetValue(a)
                 Next
-                Text = strfix2
+                Text = strBack
                 SelectionStart = intlstr + 1
 
             End If
@@ -253,12 +253,12 @@ Public Class TxtConta
             ' Handling every printable key stops the TextBox inserting it; only aMask decides the
             ' text.
             e.Handled = True
-            strfix3 = ""
+            strTyped = ""
             For a = 0 To aMask.Length - 1
-                strfix3 = strfix3 + aMask.GetValue(a)
+                strTyped = strTyped + aMask.GetValue(a)
             Next
 
-            Text = strfix3
+            Text = strTyped
             SelectionStart = intlstr + 1
         End If
 
@@ -404,7 +404,7 @@ Public Class TxtConta
             Dim interval As Long
             Dim nivel As Long
             Dim lstr As String
-            Dim strfix2 As String
+            Dim strDigits As String
 
 
             interval = 0
@@ -423,9 +423,9 @@ Public Class TxtConta
                         Case "&"
                             strfixre = ""
                             strfixre = Text.Substring(interval, cn - interval)
-                            strfix2 = FilterString(strfixre, "0123456789")
-                            If Not strfix2 = vbNullString Then
-                                strfixre = strfix2
+                            strDigits = FilterString(strfixre, "0123456789")
+                            If Not strDigits = vbNullString Then
+                                strfixre = strDigits
                                 Do While strfixre.Length < cn - interval
                                     strfixre = "0" & strfixre
                                 Loop
@@ -439,10 +439,10 @@ Public Class TxtConta
 
                             strfixre = ""
                             strfixre = Text.Substring(interval, cn + 1 - interval)
-                            strfix2 = FilterString(strfixre, "0123456789")
+                            strDigits = FilterString(strfixre, "0123456789")
 
-                            If Not strfix2 = vbNullString Then
-                                strfixre = strfix2
+                            If Not strDigits = vbNullString Then
+                                strfixre = strDigits
                                 Do While strfixre.Length < cn + 1 - interval
                                     strfixre = "0" & strfixre
                                 Loop
