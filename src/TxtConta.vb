@@ -95,9 +95,9 @@ Public Class TxtConta
     Private Sub TxtConta1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Dim boutcome As Boolean
         Dim cn As Long
-        Dim caret As Object
+        Dim intlstr As Object
 
-        caret = SelectionStart
+        intlstr = SelectionStart
         On Error Resume Next
 
         Select Case e.KeyCode
@@ -108,17 +108,17 @@ Public Class TxtConta
             Case Keys.Right
                 ' Right moves the caret onto the next separator at or after it; with none ahead
                 ' the caret stays where it was.
-                For a = caret To aMask.Length - 1
+                For a = intlstr To aMask.Length - 1
                     Select Case aMskMask.GetValue(a)
                         Case "&"
-                            caret = a
+                            intlstr = a
                             Exit For
                     End Select
                 Next
-                SelectionStart = caret
+                SelectionStart = intlstr
             Case Keys.Left
                 boutcome = False
-                cn = caret
+                cn = intlstr
                 ' Left looks back for two separators and puts the caret two places past the
                 ' earlier one; if fewer than two are behind the caret it goes to 0.
                 Do While cn >= 0
@@ -129,8 +129,8 @@ Public Class TxtConta
                                 Select Case aMskMask.GetValue(cn)
                                     Case "&"
                                         boutcome = True
-                                        caret = cn + 2
-                                        SelectionStart = caret
+                                        intlstr = cn + 2
+                                        SelectionStart = intlstr
                                         ' Setting cn to 0 makes the outer decrement drop it to -1,
                                         ' which ends the outer loop as well.
                                         cn = 0
@@ -142,11 +142,11 @@ Public Class TxtConta
                     cn -= 1
                 Loop
                 If boutcome = False Then
-                    caret = 0
-                    SelectionStart = caret
+                    intlstr = 0
+                    SelectionStart = intlstr
                 End If
             Case Keys.Delete
-                For a = caret To aMask.Length - 1
+                For a = intlstr To aMask.Length - 1
                     Select Case aMskMask.GetValue(a)
                         Case "&"
                             aMask.SetValue("."c, a)
@@ -163,7 +163,7 @@ Public Class TxtConta
                     lstr = lstr + aMask.GetValue(a)
                 Next
                 Text = lstr
-                SelectionStart = caret + 1
+                SelectionStart = intlstr + 1
         End Select
     End Sub
 
@@ -175,33 +175,33 @@ Public Class TxtConta
         Dim lstr As String
         Dim strBack As String
         Dim strTyped As String
-        Dim caret As Object
+        Dim intlstr As Object
         Dim strTemp As String
         Dim strfixre As String
         Dim strfixtemp As String
 
-        caret = SelectionStart
+        intlstr = SelectionStart
         On Error Resume Next
 
         If System.Char.IsControl(e.KeyChar) Then
 
             If e.KeyChar = ControlChars.Back Then
-                If caret <> 0 Then
-                    Select Case aMskMask.GetValue(caret - 1)
+                If intlstr <> 0 Then
+                    Select Case aMskMask.GetValue(intlstr - 1)
                         Case "&"
-                            caret = caret - 1
-                            aMask.SetValue("."c, caret)
+                            intlstr = intlstr - 1
+                            aMask.SetValue("."c, intlstr)
                             ' The extra decrement balances the "+ 1" when SelectionStart is set,
                             ' so the caret lands on the slot just cleared.
-                            caret = caret - 1
+                            intlstr = intlstr - 1
                         Case Else
-                            caret = caret - 1
-                            aMask.SetValue("x"c, caret)
-                            caret = caret - 1
+                            intlstr = intlstr - 1
+                            aMask.SetValue("x"c, intlstr)
+                            intlstr = intlstr - 1
                     End Select
                 Else
                     ' Backspace at position 0 changes nothing and leaves the caret at 0.
-                    caret = -1
+                    intlstr = -1
                 End If
                 e.Handled = True
                 strBack = ""
@@ -209,43 +209,43 @@ Public Class TxtConta
                     strBack = strBack + aMask.GetValue(a)
                 Next
                 Text = strBack
-                SelectionStart = caret + 1
+                SelectionStart = intlstr + 1
 
             End If
 
         Else
-            Select Case aMskMask.GetValue(caret)
+            Select Case aMskMask.GetValue(intlstr)
                 Case "&"
                     ' A key typed on a separator goes into the slot after it, so typing runs
                     ' straight through the dots.
-                    caret = caret + 1
-                    Select Case aMskMask.GetValue(caret)
+                    intlstr = intlstr + 1
+                    Select Case aMskMask.GetValue(intlstr)
                         Case "#"
                             If System.Char.IsDigit(e.KeyChar) Then
-                                aMask.SetValue(e.KeyChar, caret)
+                                aMask.SetValue(e.KeyChar, intlstr)
                             Else
                                 ' A non-digit on a digit slot writes nothing, and with the "+ 1"
                                 ' below the caret stays put.
-                                caret = caret - 1
+                                intlstr = intlstr - 1
                             End If
                         Case "&"
 
                             If System.Char.IsDigit(e.KeyChar) Then
-                                aMask.SetValue(e.KeyChar, caret)
+                                aMask.SetValue(e.KeyChar, intlstr)
                             End If
                     End Select
                 Case Else
-                    Select Case aMskMask.GetValue(caret)
+                    Select Case aMskMask.GetValue(intlstr)
                         Case "#"
                             If System.Char.IsDigit(e.KeyChar) Then
-                                aMask.SetValue(e.KeyChar, caret)
+                                aMask.SetValue(e.KeyChar, intlstr)
                             Else
-                                caret = caret - 1
+                                intlstr = intlstr - 1
                             End If
                         Case "&"
 
                             If System.Char.IsDigit(e.KeyChar) Then
-                                aMask.SetValue(e.KeyChar, caret)
+                                aMask.SetValue(e.KeyChar, intlstr)
                             End If
                     End Select
             End Select
@@ -259,7 +259,7 @@ Public Class TxtConta
             Next
 
             Text = strTyped
-            SelectionStart = caret + 1
+            SelectionStart = intlstr + 1
         End If
 
 
