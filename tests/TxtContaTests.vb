@@ -38,11 +38,11 @@ Public Class TxtContaTests
     Public Sub RetrocesoBorraElDigitoAnterior()
         Dim c As New Caja()
         c.Teclea("12345")
-        c.Teclea(ChrW(8))
+        c.Teclea(ControlChars.Back)
         Assert.Equal("12.34.xx.xx.xxx", c.Text)
         Assert.Equal(6, c.SelectionStart)
         c.SelectionStart = 0
-        c.Teclea(ChrW(8))
+        c.Teclea(ControlChars.Back)
         Assert.Equal("12.34.xx.xx.xxx", c.Text)
         Assert.Equal(0, c.SelectionStart)
     End Sub
